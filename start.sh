@@ -33,6 +33,7 @@ sql() { su postgres -c "psql -tAc \"$1\""; }
 [ "$(sql "SELECT 1 FROM pg_database WHERE datname='launcher'")" = 1 ] || sql "CREATE DATABASE launcher OWNER launcher"
 PGPASSWORD=launcher PGOPTIONS='-c client_min_messages=warning' psql -q -h 127.0.0.1 -U launcher -d launcher -f src/App_Data/schema.sql
 
+# (The probe on 9000 makes mono log "Failed to receive record": harmless.)
 listening() { for i in $(seq 60); do (exec 3<>/dev/tcp/127.0.0.1/$1) 2>/dev/null && return; sleep 1; done; return 1; }
 trap 'kill $(jobs -p) 2>/dev/null' EXIT
 fastcgi-mono-server4 /applications=/:"$root/src/" /socket=tcp:127.0.0.1:9000 &
