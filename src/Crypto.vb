@@ -7,12 +7,13 @@ Namespace Passwordstate
             Using aes As Aes = Aes.Create()
                 aes.Key = Convert.FromBase64String(ConfigurationManager.AppSettings("AESKey"))
                 aes.GenerateIV()
+                Dim IV As Byte() = aes.IV
                 Using encryptor As ICryptoTransform = aes.CreateEncryptor()
                     Dim Plain As Byte() = Encoding.UTF8.GetBytes(Text)
                     Dim Encrypted As Byte() = encryptor.TransformFinalBlock(Plain, 0, Plain.Length)
-                    Dim Result(aes.IV.Length + Encrypted.Length - 1) As Byte
-                    aes.IV.CopyTo(Result, 0)
-                    Encrypted.CopyTo(Result, aes.IV.Length)
+                    Dim Result(IV.Length + Encrypted.Length - 1) As Byte
+                    IV.CopyTo(Result, 0)
+                    Encrypted.CopyTo(Result, IV.Length)
                     Return Result
                 End Using
             End Using

@@ -31,20 +31,8 @@ Public Class LaunchTests
         Return Scalar("INSERT INTO Passwords (PasswordListID, HostID, UserName, LaunchURL) VALUES (@p0, @p1, @p2, @p3) RETURNING PasswordID", ListID, HostID, UserName, "ssh://" & UserName & "@" & Unique)
     End Function
 
-    Function Audits(HostID As Integer) As List(Of String)
-        Dim Rows As New List(Of String)
-        Using conn As New NpgsqlConnection(ConnectionString)
-            conn.Open()
-            Using cmd As New NpgsqlCommand("SELECT Description FROM AuditingHosts WHERE HostID = @p0 AND ActivityType = 'Remote Session Connection' ORDER BY AuditID", conn)
-                cmd.Parameters.AddWithValue("p0", HostID)
-                Using r = cmd.ExecuteReader()
-                    While r.Read()
-                        Rows.Add(r.GetString(0))
-                    End While
-                End Using
-            End Using
-        End Using
-        Return Rows
+    Function Audits(HostID As Integer) As String()
+        Return Scalar("SELECT coalesce(array_agg(Description ORDER BY AuditID), '{}') FROM AuditingHosts WHERE HostID = @p0 AND ActivityType = 'Remote Session Connection'", HostID)
     End Function
 
     Function Load(Query As String) As String
@@ -130,7 +118,7 @@ Public Class LaunchTests
         Dim OtherCredential = AddCredential(OtherHost, "other")
         Assert.Equal("ssh://second@" & Unique, Decrypt(OpenRSLTab(Load($"RSL_HostID={HostID}&RSL_PasswordID={Second}"))(1)))
         Assert.Null(OpenRSLTab(Load($"RSL_HostID={HostID}&RSL_PasswordID={OtherCredential}")))
-        Assert.Equal(1, Audits(HostID).Count)
+        Assert.Single(Audits(HostID))
         Assert.Contains("-> second'", Audits(HostID)(0))
         Assert.Empty(Audits(OtherHost))
     End Sub
