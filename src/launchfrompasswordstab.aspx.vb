@@ -52,12 +52,8 @@ Public Class hosts_launchfrompasswordstab
         RemoteConnectionPortNumber = ""
         RemoteConnectionParameters = ""
         Dim LaunchURL As String = ""
-        Dim NumOfCredentials As Integer = 0
 
-        Dim dt As New DataTable
-        dt = Passwordstate.RemoteSessionCredential.QueryLocalAccountCredentialsForHost(HostID, BrowserBased, True, PasswordID, False)
-
-        NumOfCredentials = dt.Rows.Count
+        Dim dt As DataTable = Passwordstate.RemoteSessionCredential.QueryLocalAccountCredentialsForHost(HostID, BrowserBased, True, PasswordID, False)
 
         For Each dr As DataRow In dt.Rows
 
@@ -101,16 +97,14 @@ Public Class hosts_launchfrompasswordstab
             Dim ConvertedDateTime As Byte() = Passwordstate.Crypto.AES_Encrypt(BrowserSession)
             Dim ConvertedLaunchURL As Byte() = Passwordstate.Crypto.AES_Encrypt(LaunchURL)
 
-            Dim UseTempFor2Factor As String
             ' Hex output holds only 0-9 and A-F, so both encrypted values can go inside the
             ' single-quoted JavaScript literals without escaping.
-            UseTempFor2Factor = Passwordstate.Crypto.ToHexString(ConvertedDateTime)
-            Dim UseTempForLaunchURL As String
-            UseTempForLaunchURL = Passwordstate.Crypto.ToHexString(ConvertedLaunchURL)
+            Dim UseTempFor2Factor As String = Passwordstate.Crypto.ToHexString(ConvertedDateTime)
+            Dim UseTempForLaunchURL As String = Passwordstate.Crypto.ToHexString(ConvertedLaunchURL)
 
             ' Session.Timeout is in minutes, so this keeps the session alive for 24 hours while
             ' the remote session tab is open.
-            Session.Timeout = CStr(1440)
+            Session.Timeout = 1440
 
             If Session("RecordSessions") = "True" Then
                 Call Passwordstate.SessionRecording.StartSessionRecording(HostName, CStr(Session("UserID")), dr("UserName").ToString(), RemoteConnectionType, CStr(Session("SiteID")))
@@ -139,7 +133,7 @@ Public Class hosts_launchfrompasswordstab
 
             ' Startup scripts are keyed by type and key, so a repeat registration of "OpenWindow"
             ' in the same request does not add a second script.
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", ConnectionString.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", ConnectionString, True)
         Next
 
         dt.Dispose()

@@ -217,10 +217,8 @@ Public Class hosts_launchfrompasswordstab_aspx
         Dim titleImage As System.Web.UI.WebControls.Image
         Dim message As LiteralControl
         Dim parser As IParserAccessor
-        Dim size As New System.Web.UI.WebControls.Unit(100.0R, System.Web.UI.WebControls.UnitType.Percentage)
-        panel.Width = size
-        size = New System.Web.UI.WebControls.Unit(100.0R, System.Web.UI.WebControls.UnitType.Percentage)
-        panel.Height = size
+        panel.Width = New System.Web.UI.WebControls.Unit(100.0R, System.Web.UI.WebControls.UnitType.Percentage)
+        panel.Height = New System.Web.UI.WebControls.Unit(100.0R, System.Web.UI.WebControls.UnitType.Percentage)
         panel.CssClass = "mainPanel"
         containerStart = BuildInnerContainerStartLiteral()
         parser = panel
