@@ -70,18 +70,18 @@ Public Class hosts_launchfrompasswordstab
                 URLForRSL = True
             End If
 
-            Dim CredentialAuditingText2 As String = ""
+            Dim CredentialAuditingText As String = ""
             Dim HostTitle As String = dr("HostTitle").ToString()
 
             If HostTitle <> "" Then
-                CredentialAuditingText2 = HttpContext.Current.Session("FirstName") & " " & HttpContext.Current.Session("Surname") & " (" & HttpContext.Current.Session("UserID") & ") initiated a Remote Session connection to Host '" & HostName & "' (" & HostTitle & ") using credential '" & dr("TreePath").ToString() & " -> " & dr("UserName").ToString() & "'."
+                CredentialAuditingText = HttpContext.Current.Session("FirstName") & " " & HttpContext.Current.Session("Surname") & " (" & HttpContext.Current.Session("UserID") & ") initiated a Remote Session connection to Host '" & HostName & "' (" & HostTitle & ") using credential '" & dr("TreePath").ToString() & " -> " & dr("UserName").ToString() & "'."
             Else
-                CredentialAuditingText2 = HttpContext.Current.Session("FirstName") & " " & HttpContext.Current.Session("Surname") & " (" & HttpContext.Current.Session("UserID") & ") initiated a Remote Session connection to Host '" & HostName & "' using credential '" & dr("TreePath").ToString() & " -> " & dr("UserName").ToString() & "'."
+                CredentialAuditingText = HttpContext.Current.Session("FirstName") & " " & HttpContext.Current.Session("Surname") & " (" & HttpContext.Current.Session("UserID") & ") initiated a Remote Session connection to Host '" & HostName & "' using credential '" & dr("TreePath").ToString() & " -> " & dr("UserName").ToString() & "'."
             End If
 
             ' A missing session value compares equal to "", so no reason text is added.
             If Session("AccessReason") <> "" Then
-                CredentialAuditingText2 &= " Reason = " & Session("AccessReason")
+                CredentialAuditingText &= " Reason = " & Session("AccessReason")
             End If
             ' Cleared after use so a reason entered for one launch is not written into later audit
             ' entries, including later rows in this loop.
@@ -89,7 +89,7 @@ Public Class hosts_launchfrompasswordstab
 
             ' The audit entry is written before recording starts or the tab opens. CInt throws on
             ' an empty or non-numeric ID and stops the launch.
-            Call Passwordstate.Audit.AddHostAuditing("Remote Session Connection", CredentialAuditingText2, CInt(dr("PasswordListID").ToString()), CInt(dr("PasswordID").ToString()), HostID)
+            Call Passwordstate.Audit.AddHostAuditing("Remote Session Connection", CredentialAuditingText, CInt(dr("PasswordListID").ToString()), CInt(dr("PasswordID").ToString()), HostID)
 
             Dim BrowserSession As String
             BrowserSession = Passwordstate.Common.GetCurrentDateTime().ToString
@@ -99,8 +99,8 @@ Public Class hosts_launchfrompasswordstab
 
             ' Hex output holds only 0-9 and A-F, so both encrypted values can go inside the
             ' single-quoted JavaScript literals without escaping.
-            Dim UseTempFor2Factor As String = Passwordstate.Crypto.ToHexString(ConvertedDateTime)
-            Dim UseTempForLaunchURL As String = Passwordstate.Crypto.ToHexString(ConvertedLaunchURL)
+            Dim DateTimeHex As String = Passwordstate.Crypto.ToHexString(ConvertedDateTime)
+            Dim LaunchURLHex As String = Passwordstate.Crypto.ToHexString(ConvertedLaunchURL)
 
             ' Session.Timeout is in minutes, so this keeps the session alive for 24 hours while
             ' the remote session tab is open.
@@ -114,14 +114,14 @@ Public Class hosts_launchfrompasswordstab
                 Session("SessionRecordingID") = ""
             End If
 
-            Dim ConnectionString As String = ""
+            Dim LaunchScript As String = ""
             ' The tab title falls back to the host name when the host has no title.
             If HostTitle = "" Then
                 ' A Boolean concatenated into the script renders as "True" or "False", so
                 ' openRSLTab receives it as a string.
-                ConnectionString = "openRSLTab('" & UseTempFor2Factor & "', '" & UseTempForLaunchURL & "', '" & HttpUtility.JavaScriptStringEncode(RemoteConnectionType) & "', '" & HttpUtility.JavaScriptStringEncode(HostName) & "', '" & Session("KeySleep") & "','" & Session("SessionRecordingID") & "','" & URLForRSL & "');"
+                LaunchScript = "openRSLTab('" & DateTimeHex & "', '" & LaunchURLHex & "', '" & HttpUtility.JavaScriptStringEncode(RemoteConnectionType) & "', '" & HttpUtility.JavaScriptStringEncode(HostName) & "', '" & Session("KeySleep") & "','" & Session("SessionRecordingID") & "','" & URLForRSL & "');"
             Else
-                ConnectionString = "openRSLTab('" & UseTempFor2Factor & "', '" & UseTempForLaunchURL & "', '" & HttpUtility.JavaScriptStringEncode(RemoteConnectionType) & "', '" & HttpUtility.JavaScriptStringEncode(HostTitle) & "', '" & Session("KeySleep") & "','" & Session("SessionRecordingID") & "','" & URLForRSL & "');"
+                LaunchScript = "openRSLTab('" & DateTimeHex & "', '" & LaunchURLHex & "', '" & HttpUtility.JavaScriptStringEncode(RemoteConnectionType) & "', '" & HttpUtility.JavaScriptStringEncode(HostTitle) & "', '" & Session("KeySleep") & "','" & Session("SessionRecordingID") & "','" & URLForRSL & "');"
             End If
 
             ' Removing the launch keys means a later first load of this page finds them empty and
@@ -133,7 +133,7 @@ Public Class hosts_launchfrompasswordstab
 
             ' Startup scripts are keyed by type and key, so a repeat registration of "OpenWindow"
             ' in the same request does not add a second script.
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", ConnectionString, True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", LaunchScript, True)
         Next
 
         dt.Dispose()
