@@ -45,12 +45,9 @@ Public Class hosts_launchfrompasswordstab
         Dim URLForRSL As Boolean = False
         Dim HostType As String = ""
         Dim OperatingSystem As String = ""
-        Dim RemoteConnectionPortNumber As String
-        Dim RemoteConnectionType As String
-        Dim RemoteConnectionParameters As String
-        RemoteConnectionType = ""
-        RemoteConnectionPortNumber = ""
-        RemoteConnectionParameters = ""
+        Dim RemoteConnectionPortNumber As String = ""
+        Dim RemoteConnectionType As String = ""
+        Dim RemoteConnectionParameters As String = ""
         Dim LaunchURL As String = ""
 
         Dim dt As DataTable = Passwordstate.RemoteSessionCredential.QueryLocalAccountCredentialsForHost(HostID, BrowserBased, True, PasswordID, False)
@@ -91,8 +88,7 @@ Public Class hosts_launchfrompasswordstab
             ' an empty or non-numeric ID and stops the launch.
             Call Passwordstate.Audit.AddHostAuditing("Remote Session Connection", CredentialAuditingText, CInt(dr("PasswordListID").ToString()), CInt(dr("PasswordID").ToString()), HostID)
 
-            Dim BrowserSession As String
-            BrowserSession = Passwordstate.Common.GetCurrentDateTime().ToString
+            Dim BrowserSession As String = Passwordstate.Common.GetCurrentDateTime().ToString
 
             Dim ConvertedDateTime As Byte() = Passwordstate.Crypto.AES_Encrypt(BrowserSession)
             Dim ConvertedLaunchURL As Byte() = Passwordstate.Crypto.AES_Encrypt(LaunchURL)
