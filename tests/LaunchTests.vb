@@ -118,8 +118,9 @@ Public Class LaunchTests
         Dim OtherCredential = AddCredential(OtherHost, "other")
         Assert.Equal("ssh://second@" & Unique, Decrypt(OpenRSLTab(Load($"RSL_HostID={HostID}&RSL_PasswordID={Second}"))(1)))
         Assert.Null(OpenRSLTab(Load($"RSL_HostID={HostID}&RSL_PasswordID={OtherCredential}")))
-        Assert.Single(Audits(HostID))
-        Assert.Contains("-> second'", Audits(HostID)(0))
+        Dim HostAudits = Audits(HostID)
+        Assert.Single(HostAudits)
+        Assert.Contains("-> second'", HostAudits(0))
         Assert.Empty(Audits(OtherHost))
     End Sub
 
